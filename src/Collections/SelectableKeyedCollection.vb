@@ -1,0 +1,68 @@
+Imports System.Collections.ObjectModel
+
+Namespace Collections
+    ''' <summary>
+    ''' Keyed collection that remembers the selected key rather than a position, so SelectedItem
+    ''' looks the item up by key.
+    ''' </summary>
+    Public Class SelectableKeyedCollection(Of TKey, TItem As IKeyable(Of TKey))
+        Inherits KeyedCollection(Of TKey, TItem)
+
+        Private _selectedIndex As TKey
+
+        Public Sub New()
+
+        End Sub
+
+#Region "Events"
+        Public Event SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+#End Region
+
+#Region "Properties"
+        Public Property SelectedIndex As TKey
+            Get
+                Return _selectedIndex
+            End Get
+            Set(ByVal value As TKey)
+                ' Only keys already in the collection can be selected. ClearSelected is the way to
+                ' deselect, and it raises no event.
+                If Not Contains(value) Then
+                    Throw New KeyNotFoundException("Key value of " & value.ToString() & " was not found in the collection. If you want to set the index to null, call the ClearSelected method.")
+                Else
+                    _selectedIndex = value
+                    RaiseEvent SelectedIndexChanged(Me, EventArgs.Empty)
+                End If
+            End Set
+        End Property
+
+        Public Property SelectedItem As TItem
+            Get
+                If _selectedIndex Is Nothing Then
+                    Return Nothing
+                Else
+                    Return Me(_selectedIndex)
+                End If
+            End Get
+            Set(ByVal value As TItem)
+                ' Selecting by item stores its Key without raising SelectedIndexChanged. Passing
+                ' Nothing deselects.
+                If Contains(value) Then
+                    _selectedIndex = value.Key
+                ElseIf value Is Nothing Then
+                    'Deselect
+                    ClearSelected()
+                Else
+                    Throw New ArgumentException("The item was not found in the SelectableKeyedCollection(Of " & GetType(TKey).ToString() & ", " & GetType(TItem).ToString() & "); it cannot be selected.")
+                End If
+            End Set
+        End Property
+#End Region
+
+#Region "Methods"
+        Public Sub ClearSelected()
+            'Deselect; set to nothing
+            _selectedIndex = Nothing
+        End Sub
+#End Region
+    End Class
+End Namespace
