@@ -146,7 +146,7 @@ Namespace Collections
                     Case "Item"
                         If isString Then
                             'String is a special exception, oh the joy...
-                            newItem = CType(reader.ReadString(fieldKey.Size), T)
+                            newItem = CType(CObj(reader.ReadString(fieldKey.Size)), T)
                         Else
                             'Create a new item, then tell it to deserialize itself.
                             newItem = CType(Activator.CreateInstance(GetType(T)), T)
