@@ -36,7 +36,7 @@ Namespace SystemInfo
                 If ret = 0 Then
                     For i = 0 To entriesRead - 1
                         ' Entries lie back to back in the returned buffer, structSize bytes apart.
-                        tmpBuffer = New IntPtr(bufPtr.ToInt32() + i * structSize)
+                        tmpBuffer = New IntPtr(bufPtr.ToInt64() + i * structSize)
                         serverInfo = DirectCast(Marshal.PtrToStructure(tmpBuffer, GetType(SERVER_INFO_100)), SERVER_INFO_100)
                         list.Add(serverInfo.sv100_name)
                     Next

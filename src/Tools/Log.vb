@@ -199,9 +199,9 @@ Namespace Tools
 
             If forXMLfile Then
                 Dim xsl = ""
-                ' Splitting on CR and trimming also removes the LF of each CRLF. For example
-                ' "A\r\nB" gives two items, "A" and "B".
-                For Each line In systemText.Split(Chr(13))
+                ' Splitting on CR and LF takes CRLF and LF line ends alike; the empty pieces
+                ' between CR and LF are skipped. For example "A\r\nB" gives two items, "A" and "B".
+                For Each line In systemText.Split(Chr(13), Chr(10))
                     If Not String.IsNullOrEmpty(line.Trim) Then
                         xsl &= "<item><value>" & line.Trim & "</value></item>" & Environment.NewLine
                     End If
@@ -256,6 +256,7 @@ Namespace Tools
             _xslFileName = productName & "Log.xsl"
             _xslFilePathName = Application.DataDirectory() & "\" & _xslFileName
             _errorEventShownIs = True
+            _debug = Application.IsDebugging
 
             ' The result for the text file is ignored; only the XML result decides whether the
             ' stylesheet is rebuilt.
