@@ -81,7 +81,6 @@ Public Class CircularBuffer(Of T)
     Private Sub _Resize(ByVal oldCapacity As Integer, newCapacity As Integer)
         Dim buffer() As T
         Dim length As Integer = newCapacity - 1
-        Me._head = 0
         If newCapacity < oldCapacity Then
             If Me._overflow Then
                 'Steps involved: GetBuffer, Copy.
@@ -95,7 +94,7 @@ Public Class CircularBuffer(Of T)
             Else
                 'Steps involved: Copy.
                 ReDim Preserve Me._buffer(length)
-                If length <= Me._tail Then
+                If newCapacity <= Me._tail Then
                     Me._overflow = True
                     Me._tail = 0
                 End If
@@ -116,6 +115,8 @@ Public Class CircularBuffer(Of T)
             ' The Capacity setter never passes equal values.
             Throw New ArgumentException("Resize requires that both capacities not be the same.")
         End If
+        ' Reset only now, because GetBuffer above reads the head to copy oldest first.
+        Me._head = 0
     End Sub
 
     Public Sub Add(ByVal items() As T)
@@ -140,7 +141,7 @@ Public Class CircularBuffer(Of T)
         ElseIf Me._overflow Then
             ' Capacity 5, head 3, length 4: slots 3 and 4 are written, then slots 0 and 1, and
             ' head becomes 2.
-            If Me._head + length > Me._capacity Then
+            If Me._head + length >= Me._capacity Then
                 Dim length2 As Integer = Me._capacity - Me._head
                 Dim length3 As Integer = length - length2
                 Array.Copy(items, offset, Me._buffer, Me._head, length2)
@@ -196,7 +197,7 @@ Public Class CircularBuffer(Of T)
 
     Public Sub BackHead(ByVal count As Integer)
         Me._head -= count
-        If Me._head <= 0 Then Me._head += Me.Size
+        If Me._head < 0 Then Me._head += Me.Size
         ' In a full buffer the write position equals the head, so it moves with it.
         If Me._overflow Then Me._tail = Me._head
     End Sub
@@ -257,8 +258,8 @@ Public Class CircularBuffer(Of T)
             ElseIf size > Me._tail Then
                 Throw New InvalidOperationException("The given size exceeds the size of the buffer (requested=" & size & ", actual=" & Me._tail & ").")
             Else
-                Dim buffer(Me._tail - 1) As T
-                Array.Copy(Me._buffer, 0, buffer, 0, Me._tail)
+                Dim buffer(size - 1) As T
+                Array.Copy(Me._buffer, 0, buffer, 0, size)
                 Return buffer
             End If
         End If

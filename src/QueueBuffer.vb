@@ -271,7 +271,7 @@ Public Class QueueBuffer(Of T As IComparable(Of T))
     ''' Sets the capacity of the buffer.
     ''' </summary>
     Private Sub _SetCapacity()
-        If _capacity < _items.Length Then
+        If _capacity < _count Then
             _count = _capacity
         End If
 
@@ -328,14 +328,14 @@ Public Class QueueBuffer(Of T As IComparable(Of T))
         'Deep clone.
         ReDim clone._items(_items.Count - 1)
 
-        ' Value types are copied by assignment. For reference types, every slot is cloned,
-        ' including those past Count, so each must hold an ICloneable instance.
+        ' Value types are copied by assignment. For reference types, the queued items are
+        ' cloned, so each of them must be an ICloneable instance.
         If GetType(T).IsValueType Then
             For n As Integer = 0 To _items.Count - 1
                 clone._items(n) = _items(n)
             Next
         Else
-            For n As Integer = 0 To _items.Count - 1
+            For n As Integer = 0 To _count - 1
                 clone._items(n) = CType(DirectCast(_items(n), ICloneable).Clone, T)
             Next
         End If

@@ -48,11 +48,11 @@ Public Class RegEx
     End Function
 
     Public Shared Function GetDirectory(value As String) As String
-        Return value.Replace(GetBasename(value), String.Empty)
+        Return value.Substring(0, value.Length - GetBasename(value).Length)
     End Function
 
     Public Shared Function GetFilenameExtension(value As String) As String
-        Dim expression As New System.Text.RegularExpressions.Regex(".[^\\.]+$")
+        Dim expression As New System.Text.RegularExpressions.Regex("\.[^\\.]+$")
         Return expression.Match(value).Groups(0).Value.Replace(".", "")
     End Function
 

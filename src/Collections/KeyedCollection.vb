@@ -97,7 +97,7 @@ Namespace Collections
                 ' This marks the end of the items for FromBytes.
                 writer.Write("End", CInt(0))
             Finally
-                writer.PopByteCounter()
+                length = CInt(writer.PopByteCounter())
             End Try
 
             Return length

@@ -133,9 +133,9 @@ Namespace Collections
                 End Try
             End If
 
-            ' Loading replaces existing content. Clearing the inner list raises no Reset or
-            ' removal notices, and a failure further down leaves the collection partly filled.
-            Me.Items.Clear()
+            ' Loading replaces existing content. Clearing goes through ClearItems, so observers get
+            ' the Reset notice; a failure further down leaves the collection partly filled.
+            Me.Clear()
 
             ' Reading stops at the end of the stream or at an End field. A nested collection
             ' therefore stops at its own marker and leaves the rest of the stream to its owner.
@@ -204,8 +204,7 @@ Namespace Collections
         End Sub
 
         Public Function ToArray() As T()
-            Dim list As List(Of T) = Me.Items
-            Return list.ToArray()
+            Return Me.Items.ToArray()
         End Function
 
         ''' <summary>
@@ -231,7 +230,10 @@ Namespace Collections
             For Each item As T In Me.Items
                 'Ensure object implements IKeyValuePairSerializable unless string.
 
-                If TypeOf item Is IKeyValuePairSerializable OrElse TypeOf item Is String Then
+                If TypeOf item Is String Then
+                    ' A string is written as a string field, which FromBytes reads with ReadString.
+                    writer.Write("Item", CStr(CObj(item)))
+                ElseIf TypeOf item Is IKeyValuePairSerializable Then
                     'Write the object.
                     writer.Write("Item", CType(item, IKeyValuePairSerializable))
                 Else

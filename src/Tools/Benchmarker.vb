@@ -55,6 +55,7 @@ Namespace Tools
                 End If
 
                 _stopwatch.Stop()
+                Debug.WriteLine(text & " : Seconds=" & _stopwatch.Elapsed.TotalSeconds)
                 Return _stopwatch.Elapsed
             End If
         End Function

@@ -327,8 +327,9 @@ Namespace Tools
         ''' <returns>A string containing the method and its arguments.</returns>
         Private Shared Function _PrintMethodsAndArgs(ByVal ParamArray argValues As String()) As String
             Dim stackTrace As New StackTrace
-            ' Frame 0 is this method, so frame 1 is the method that called it.
-            Dim callingMethod As MethodBase = stackTrace.GetFrame(1).GetMethod
+            ' Frame 0 is this method and frame 1 the public Analyzer method, so frame 2 is the
+            ' method that called it.
+            Dim callingMethod As MethodBase = stackTrace.GetFrame(2).GetMethod
 
             Dim output As String = String.Empty
             Dim printToConsole As Boolean = True
@@ -356,12 +357,11 @@ Namespace Tools
 
                 Dim space As String = String.Empty
 
-                ' Callers start at frame 2, and each one is indented one tab deeper than the last.
-                ' With the default depth of 6 the output holds seven lines. The stack must be at
-                ' least _callStackDepth + 2 frames deep, because GetFrame returns Nothing past the
-                ' end.
-                For i As Integer = 0 To _callStackDepth - 1
-                    output += _PrintMethodAndArgs(stackTrace.GetFrame(i + 2).GetMethod, i + 1, New String() {}) + Environment.NewLine
+                ' Its callers start at frame 3, and each one is indented one tab deeper than the
+                ' last. With the default depth of 6 the output holds seven lines, fewer when the
+                ' stack ends sooner.
+                For i As Integer = 0 To Math.Min(_callStackDepth, stackTrace.FrameCount - 3) - 1
+                    output += _PrintMethodAndArgs(stackTrace.GetFrame(i + 3).GetMethod, i + 1, New String() {}) + Environment.NewLine
                 Next
             End If
 
@@ -373,12 +373,14 @@ Namespace Tools
         ''' </summary>
         ''' <param name="argValues">An array of values to supply the arguments with. There must be at least up to the depth of arguments.</param>
         Public Shared Sub PrintMethodsAndArgs(ByVal ParamArray argValues As String())
+            OnDebugMessageCreated(Nothing, _PrintMethodsAndArgs(argValues))
         End Sub
 
         ''' <summary>
         ''' Prints out the method name and argument name.
         ''' </summary>
         Public Shared Sub PrintMethodsAndArgs()
+            OnDebugMessageCreated(Nothing, _PrintMethodsAndArgs())
         End Sub
 #End Region
 
@@ -408,6 +410,7 @@ Namespace Tools
 
             ' The elapsed time stays in _trackTimer until the next StartTrackTime.
             _trackTimer.Stop()
+            OnDebugMessageCreated(Nothing, message & " : Seconds=" & _trackTimer.Elapsed.TotalSeconds)
         End Sub
     End Class
 End Namespace
