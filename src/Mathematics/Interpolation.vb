@@ -21,13 +21,11 @@ Public Class Interpolation
         ' CInt rounds the step, and a valueCount of 0 makes CInt throw OverflowException. Example:
         ' low 0, high 10, count 5 gives step 2 and values 8, 6, 4, 2.
         Dim stepSize As Integer = CInt(difference / valueCount)
-        ' This array has valueCount + 1 slots, and any slot that is not filled stays 0.
-        Dim result(valueCount) As Integer
+        ' This array has valueCount slots, and it is cut to the values stored below.
+        Dim result(valueCount - 1) As Integer
         Dim value As Integer = highValue
         Dim actualValueCount As Integer
         For i As Integer = 0 To valueCount - 1
-            actualValueCount += 1
-
             ' The step is taken before storing, so highValue itself is never in the result.
             value -= stepSize
 
@@ -36,12 +34,13 @@ Public Class Interpolation
             If value <= lowValue Then Exit For
 
             result(i) = value
+            actualValueCount += 1
 
         Next
 
         'If the actual value 
         If actualValueCount <> valueCount Then _
-            ReDim Preserve result(actualValueCount)
+            ReDim Preserve result(actualValueCount - 1)
 
         Return result
 
@@ -78,7 +77,7 @@ Public Class Interpolation
 
         Dim result(valueCount - 1) As Single
         Dim value As Single = highValue
-        If roundingDigits > 0 Then
+        If roundingDigits <> -1 Then
             result(0) = CSng(Math.Round(highValue, roundingDigits))
             result(valueCount - 1) = CSng(Math.Round(lowValue, roundingDigits))
         Else
@@ -87,12 +86,11 @@ Public Class Interpolation
         End If
         For i As Integer = 1 To valueCount - 2
             value -= stepSize
-            ' -1 means no rounding; any other value must be 0 to 15 for Math.Round. Each rounded
-            ' value feeds the next step.
-            If roundingDigits <> -1 Then _
-                value = CSng(Math.Round(value, roundingDigits))
-
             result(i) = value
+            ' -1 means no rounding; any other value must be 0 to 15 for Math.Round. Only the
+            ' stored value is rounded, so rounding error does not build up from step to step.
+            If roundingDigits <> -1 Then _
+                result(i) = CSng(Math.Round(value, roundingDigits))
 
         Next
 

@@ -31,7 +31,7 @@ Namespace Mathematics
 
         Private _Low As Single
         Private _High As Single
-        Public Shared ReadOnly Empty As Range
+        Public Shared ReadOnly Empty As New Range(Single.NaN, Single.NaN)
 
 #End Region
 
@@ -109,7 +109,7 @@ Namespace Mathematics
 
         Private _Low As Double
         Private _High As Double
-        Public Shared ReadOnly Empty As RangeDouble
+        Public Shared ReadOnly Empty As New RangeDouble(Double.NaN, Double.NaN)
 
 #End Region
 

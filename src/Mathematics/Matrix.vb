@@ -612,7 +612,7 @@ Namespace Mathematics
                 ' matrix on the native path.
                 If Me._matrix(0, 0).Magnitude <> 0 Then
                     Dim z As ComplexDouble = Me._matrix(0, 0).ToComplexDouble
-                    z.Conjugate()
+                    z = z.Conjugate()
                     ' Squaring in double keeps |z|^2 finite for magnitudes above about 1.8e19,
                     ' where the square would exceed the single-precision range.
                     z /= (z.GetMagnitudeSquared())

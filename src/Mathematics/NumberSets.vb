@@ -32,37 +32,19 @@ Namespace Mathematics
             ByVal upperBound As Integer) As List(Of Integer)
             Dim powers As New List(Of Integer) ' Output list of powers of two.
             Dim currentValue As Integer ' Current power of two.
-            Dim startPower, stopPower As Integer ' Start and Stop values.
 
             ' Check the input parameters. An exception is necessary if the lowerBound exceeds the upperBound value.
             If lowerBound > upperBound Then Throw New ArgumentException("lowerBound must not be greater or equal to upperBound (lowerBound = " & lowerBound & ", upperBound = " & upperBound & ").")
 
-            ' log10(0) is negative infinity, so a lower bound of 0 becomes 2. The list then never
-            ' holds 1.
-            If lowerBound = 0 Then lowerBound = 2
-            ' After that substitution, a range of [0, 2] lands here and yields [2].
-            If lowerBound = upperBound Then
-                powers.Add(lowerBound)
-            Else
-
-                ' The ceiling gives the smallest power of two at or above lowerBound, and the
-                ' floor gives the largest at or below upperBound. [5, 100] gives 8 and 64, so the
-                ' list is 8, 16, 32, 64.
-                startPower = CInt(2 ^ Math.Ceiling(Math.Log10(lowerBound) * _baseTwoFactor))
-                stopPower = CInt(2 ^ Math.Floor(Math.Log10(upperBound) * _baseTwoFactor))
-
-                ' A range without any power of two yields an empty list.
-                If startPower <= stopPower Then
-                    currentValue = startPower
-                    powers.Add(currentValue)
-                    ' Both ends are powers of two with start <= stop, so repeated doubling lands
-                    ' exactly on stopPower.
-                    Do Until (currentValue = stopPower)
-                        currentValue *= 2
-                        powers.Add(currentValue)
-                    Loop
-                End If
-            End If
+            ' Doubles from 1 (2^0) and keeps each power within the bounds, so [5, 100] gives 8,
+            ' 16, 32, 64, and a range without any power of two gives an empty list. Doubling
+            ' stops before it could pass upperBound, so it never overflows.
+            currentValue = 1
+            Do While currentValue <= upperBound
+                If currentValue >= lowerBound Then powers.Add(currentValue)
+                If currentValue > upperBound \ 2 Then Exit Do
+                currentValue *= 2
+            Loop
 
             Return powers
         End Function
@@ -79,11 +61,11 @@ Namespace Mathematics
             ByVal lowerBound As Single, _
             ByVal upperBound As Single) As List(Of Single)
             Dim powers As New List(Of Single) ' Output list of powers of two.
-            ' CInt rounds half to even (2.5 becomes 2, 3.5 becomes 4) and throws OverflowException
-            ' outside the Integer range. Only whole powers are returned.
-            Dim values As List(Of Integer) = GetPowersOfTwo(CInt(lowerBound), CInt(upperBound))
+            ' Both bounds are rounded down, and powers below lowerBound are dropped, so (2.5, 10)
+            ' gives 4, 8. CInt throws OverflowException outside the Integer range.
+            Dim values As List(Of Integer) = GetPowersOfTwo(CInt(Math.Floor(lowerBound)), CInt(Math.Floor(upperBound)))
             For Each value As Integer In values
-                powers.Add(value)
+                If value >= lowerBound Then powers.Add(value)
             Next
             Return powers
         End Function

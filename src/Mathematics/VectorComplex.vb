@@ -471,7 +471,7 @@ Namespace Mathematics
                         myBinaryWriter.Write(0.0F)
                     Next J
                 Else
-                    For J As Integer = 0 To count
+                    For J As Integer = 0 To count - 1
                         myBinaryWriter.Write(Me.Contents(J).Real)
                         myBinaryWriter.Write(Me.Contents(J).Imaginary)
                     Next J
@@ -486,10 +486,9 @@ Namespace Mathematics
         End Function
 
         Public Function ToBytes() As Byte()
-            ' Passing Length - 1 takes the second branch of ToBytes(count), which writes elements
-            ' 0 through count inclusive, so every element is written once, 8 bytes each. An empty
-            ' vector gives an empty array.
-            Return ToBytes(Me.Contents.Length - 1)
+            ' Passing Length writes every element once, 8 bytes each, with no zero padding. An
+            ' empty vector gives an empty array.
+            Return ToBytes(Me.Contents.Length)
         End Function
 
 #End Region
