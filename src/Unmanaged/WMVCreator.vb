@@ -69,13 +69,10 @@ Namespace Unmanaged.WMVCreator
         End Sub
 
         ''' <summary>
-        ''' Sends one frame; a frame of another size is scaled to the input size first.
+        ''' Sends one frame of the input size, row by row.
         ''' </summary>
         Public Sub AddFrame(ByVal frame As Drawing.Bitmap)
-            Dim image As Drawing.Bitmap = frame
-            If frame.Width <> _inputWidth OrElse frame.Height <> _inputHeight Then image = New Drawing.Bitmap(frame, _inputWidth, _inputHeight)
-
-            Dim data As Drawing.Imaging.BitmapData = image.LockBits(New Drawing.Rectangle(0, 0, _inputWidth, _inputHeight), Drawing.Imaging.ImageLockMode.ReadOnly, Drawing.Imaging.PixelFormat.Format32bppArgb)
+            Dim data As Drawing.Imaging.BitmapData = frame.LockBits(New Drawing.Rectangle(0, 0, _inputWidth, _inputHeight), Drawing.Imaging.ImageLockMode.ReadOnly, Drawing.Imaging.PixelFormat.Format32bppArgb)
             Dim row(_inputWidth * 4 - 1) As Byte
             Try
                 For y As Integer = 0 To _inputHeight - 1
@@ -83,8 +80,7 @@ Namespace Unmanaged.WMVCreator
                     _process.StandardInput.BaseStream.Write(row, 0, row.Length)
                 Next
             Finally
-                image.UnlockBits(data)
-                If image IsNot frame Then image.Dispose()
+                frame.UnlockBits(data)
             End Try
         End Sub
 
