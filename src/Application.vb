@@ -17,14 +17,14 @@ Public Class Application
                 Dim ipExt As System.Net.NetworkInformation.UnicastIPAddressInformationCollection = nic.GetIPProperties.UnicastAddresses
 
                 For Each conn As System.Net.NetworkInformation.UnicastIPAddressInformation In ipExt
-                    If conn.Address.AddressFamily = Net.Sockets.AddressFamily.InterNetwork Then
+                    If conn.Address.AddressFamily = Net.Sockets.AddressFamily.InterNetwork AndAlso Not Net.IPAddress.IsLoopback(conn.Address) Then
                         Return conn.Address.ToString
                     End If
                 Next
 
             Next
 
-            ' Reached only when no adapter has any IPv4 address.
+            ' Reached only when no adapter has any IPv4 address other than loopback.
             Throw New IpAddressNotFoundException
         End Get
     End Property

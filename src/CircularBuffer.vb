@@ -33,6 +33,7 @@ Public Class CircularBuffer(Of T)
                 Throw New IndexOutOfRangeException("Value of " & value & " must be less than " & Me._capacity & ".")
             End If
             Me._head = value
+            If Me._overflow Then Me._tail = Me._head
         End Set
     End Property
 

@@ -183,7 +183,7 @@ Public Class CryptoTools
         Dim bstr As IntPtr = IntPtr.Zero
         Try
             bstr = Marshal.SecureStringToBSTR(input)
-            data = New Byte(input.Length * 2) {}
+            data = New Byte(input.Length * 2 - 1) {}
             Marshal.Copy(bstr, data, 0, data.Length)
             result = Encoding.UTF8.GetString(_Hash(data, 0, data.Length))
         Finally

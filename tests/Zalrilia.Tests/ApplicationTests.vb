@@ -6,8 +6,9 @@ Public Class ApplicationTests
     <Fact>
     Public Sub AnswersForThisMachineAndProcess()
         Dim addresses = NetworkInterface.GetAllNetworkInterfaces().SelectMany(Function(nic) nic.GetIPProperties().UnicastAddresses).
-            Where(Function(a) a.Address.AddressFamily = Net.Sockets.AddressFamily.InterNetwork).Select(Function(a) a.Address.ToString())
-        Assert.Contains(Zalrilia.Application.IpAddress, addresses)
+            Where(Function(a) a.Address.AddressFamily = Net.Sockets.AddressFamily.InterNetwork AndAlso Not Net.IPAddress.IsLoopback(a.Address)).
+            Select(Function(a) a.Address.ToString())
+        If addresses.Any() Then Assert.Contains(Zalrilia.Application.IpAddress, addresses)
         Assert.Equal(IntPtr.Size = 8, Zalrilia.Application.Is64Bit)
         Assert.Equal(Debugger.IsAttached, Zalrilia.Application.IsDebugging)
         Assert.True(Directory.Exists(Zalrilia.Application.DataDirectory()))

@@ -47,6 +47,9 @@ Public Class CircularBufferTests
         Assert.Equal(0, buffer.Head)
         buffer.Add("e")
         Assert.Equal({"b", "c", "d", "e"}, buffer.GetBuffer())
+        buffer.Head = 3
+        buffer.Add("f")
+        Assert.Equal({"e", "b", "c", "f"}, buffer.GetBuffer())
     End Sub
 
     <Fact>

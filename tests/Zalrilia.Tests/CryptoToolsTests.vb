@@ -49,6 +49,7 @@ Public Class CryptoToolsTests
             Assert.NotEqual(CryptoTools.HashInput("abc"), CryptoTools.HashInput("abd"))
             Assert.Equal(CryptoTools.HashInput(_Secure("abc")), CryptoTools.HashInput(_Secure("abc")))
             Assert.NotEqual(CryptoTools.HashInput(_Secure("abc")), CryptoTools.HashInput(_Secure("abd")))
+            Assert.Equal(CryptoTools.HashInput(Text.Encoding.Unicode.GetBytes("abc")), CryptoTools.HashInput(_Secure("abc")))
         Finally
             IO.File.Delete(fileName)
         End Try
