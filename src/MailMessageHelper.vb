@@ -38,7 +38,13 @@ Public Class MailMessageHelper
         msgMail.Subject = subject
         msgMail.Body = message
 
-        client.Send(msgMail)
+        ' Send opens the server connection; both are released even when it throws.
+        Try
+            client.Send(msgMail)
+        Finally
+            msgMail.Dispose()
+            client.Dispose()
+        End Try
 
     End Sub
 

@@ -165,16 +165,16 @@ Public Class CryptoTools
 
     Public Shared Function HashFile(filename As String) As String
         Dim data As Byte() = File.ReadAllBytes(filename)
-        Return Encoding.UTF8.GetString(_Hash(data, 0, data.Length))
+        Return Convert.ToBase64String(_Hash(data, 0, data.Length))
     End Function
 
     Public Shared Function HashInput(input As String) As String
         Dim data As Byte() = Encoding.UTF8.GetBytes(input)
-        Return Encoding.UTF8.GetString(_Hash(data, 0, data.Length))
+        Return Convert.ToBase64String(_Hash(data, 0, data.Length))
     End Function
 
     Public Shared Function HashInput(input() As Byte) As String
-        Return Encoding.UTF8.GetString(_Hash(input, 0, input.Length))
+        Return Convert.ToBase64String(_Hash(input, 0, input.Length))
     End Function
 
     Public Shared Function HashInput(input As SecureString) As String
@@ -185,7 +185,7 @@ Public Class CryptoTools
             bstr = Marshal.SecureStringToBSTR(input)
             data = New Byte(input.Length * 2 - 1) {}
             Marshal.Copy(bstr, data, 0, data.Length)
-            result = Encoding.UTF8.GetString(_Hash(data, 0, data.Length))
+            result = Convert.ToBase64String(_Hash(data, 0, data.Length))
         Finally
             If bstr <> IntPtr.Zero Then
                 Marshal.ZeroFreeBSTR(bstr)
@@ -209,9 +209,10 @@ Public Class CryptoTools
     Public Shared Function VerifyXmlDocument(document As XmlDocument, publicKey As RSA) As Boolean
         Dim signatureNode As XmlNode
         Dim signedXml = New SignedXml(document)
-        ' Takes the first Signature element in the XML-DSig namespace, so the document is expected
-        ' to be signed already.
+        ' Takes the first Signature element in the XML-DSig namespace; a document without one is
+        ' not verified.
         signatureNode = document.GetElementsByTagName("Signature", "http://www.w3.org/2000/09/xmldsig#")(0)
+        If signatureNode Is Nothing Then Return False
         signedXml.LoadXml(DirectCast(signatureNode, XmlElement))
         ' Checks the reference digest and the signature value against the given public key.
         Return signedXml.CheckSignature(publicKey)

@@ -6,7 +6,7 @@ Namespace SystemInfo
 
         Private Declare Unicode Function NetServerEnum Lib "netapi32" (ByVal servername As IntPtr, ByVal level As Integer, ByRef bufferPtr As IntPtr, ByVal prefMaxLen As Integer, ByRef entriesRead As Integer, ByRef totalEntries As Integer, ByVal serverType As Integer, ByVal domain As IntPtr, ByVal resumeHandle As IntPtr) As Integer
 
-        Private Declare Unicode Function NetApiBufferFree Lib "netapi32.dll" (ByRef buffer As IntPtr) As Long
+        Private Declare Unicode Function NetApiBufferFree Lib "netapi32.dll" (ByVal buffer As IntPtr) As Long
 
         ''' <summary>
         ''' Lists the names of workstations and servers visible on the network. The list is empty

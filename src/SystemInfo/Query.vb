@@ -77,11 +77,13 @@ Namespace SystemInfo
             Dim objectQuery As New ObjectQuery(queryString)
             Dim results As String()
             Using searcher As New ManagementObjectSearcher(objectQuery)
-                results = New String(searcher.Get().Count) {}
+                results = New String(searcher.Get().Count - 1) {}
                 Dim index As Integer = 0
                 For Each mo As ManagementObject In searcher.Get()
                     Dim prop As PropertyData
                     For Each prop In mo.Properties
+                        ' Starts at one slot per object and grows for objects with several properties.
+                        If index = results.Length Then ReDim Preserve results(index)
                         If prop.Value Is Nothing Then
                             results(index) = "n/a"
                         Else

@@ -160,6 +160,8 @@ Namespace Tools
 
                     End Select
                 End Using
+                ' A truncated file keeps its old creation time, which the age check above reads.
+                File.SetCreationTime(filename, Now)
             End If
 
             Return createIt
@@ -179,7 +181,8 @@ Namespace Tools
 
         ''' <summary>
         ''' Concatenates the system dumps. For XML, each non-blank line becomes one
-        ''' &lt;item&gt;&lt;value&gt; element, which the stylesheet lists under log/systemdata/item.
+        ''' &lt;item&gt;&lt;value&gt; element with its text escaped, which the stylesheet lists under
+        ''' log/systemdata/item.
         ''' </summary>
         Private Shared Function WriteSystemInformation(ByVal forXMLfile As Boolean) As String
             ' Add system information
@@ -203,7 +206,7 @@ Namespace Tools
                 ' between CR and LF are skipped. For example "A\r\nB" gives two items, "A" and "B".
                 For Each line In systemText.Split(Chr(13), Chr(10))
                     If Not String.IsNullOrEmpty(line.Trim) Then
-                        xsl &= "<item><value>" & line.Trim & "</value></item>" & Environment.NewLine
+                        xsl &= "<item><value>" & System.Security.SecurityElement.Escape(line.Trim) & "</value></item>" & Environment.NewLine
                     End If
                     ' The split array is evaluated once before the loop, so overwriting systemText
                     ' does not change the lines being iterated. After the last line it holds all

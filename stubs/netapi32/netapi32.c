@@ -53,9 +53,9 @@ int32_t NetServerEnum(void *servername, int32_t level, void **bufptr, int32_t pr
     return NERR_Success;
 }
 
-/* Declared ByRef: receives the address of the caller's buffer variable. */
-int64_t NetApiBufferFree(void **buffer)
+/* Receives the buffer that NetServerEnum handed out. */
+int64_t NetApiBufferFree(void *buffer)
 {
-    free(*buffer);
+    free(buffer);
     return NERR_Success;
 }

@@ -47,6 +47,7 @@ Public Class CryptoToolsTests
             Assert.Equal(CryptoTools.HashInput("abc"), CryptoTools.HashFile(fileName))
             Assert.Equal(CryptoTools.HashInput("abc"), CryptoTools.HashInput(Text.Encoding.UTF8.GetBytes("abc")))
             Assert.NotEqual(CryptoTools.HashInput("abc"), CryptoTools.HashInput("abd"))
+            Assert.Equal(SHA512.Create().ComputeHash(Text.Encoding.UTF8.GetBytes("abc")), Convert.FromBase64String(CryptoTools.HashInput("abc")))
             Assert.Equal(CryptoTools.HashInput(_Secure("abc")), CryptoTools.HashInput(_Secure("abc")))
             Assert.NotEqual(CryptoTools.HashInput(_Secure("abc")), CryptoTools.HashInput(_Secure("abd")))
             Assert.Equal(CryptoTools.HashInput(Text.Encoding.Unicode.GetBytes("abc")), CryptoTools.HashInput(_Secure("abc")))
