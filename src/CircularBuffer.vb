@@ -268,6 +268,9 @@ Public Class CircularBuffer(Of T)
 
     Public Sub Clear()
         ReDim Me._buffer(Me._capacity - 1)
+        Me._head = 0
+        Me._tail = 0
+        Me._overflow = False
     End Sub
 
 End Class

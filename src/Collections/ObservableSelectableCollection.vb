@@ -128,8 +128,8 @@ Namespace Collections
 
         ''' <summary>
         ''' Base removal runs first, so removal notices fire before the selection changes. Resetting
-        ''' goes through SelectedIndex, which raises SelectedIndexChanged, and -1 is always in
-        ''' range.
+        ''' or shifting goes through SelectedIndex, which raises SelectedIndexChanged; -1 is always in
+        ''' range, and so is a shifted index after the removal.
         ''' </summary>
         Protected Overrides Sub RemoveItem(ByVal index As Integer)
             'Calls the base class's implementation of this method.
@@ -138,6 +138,9 @@ Namespace Collections
             'the selected index.
             If Me.SelectedIndex = index Then
                 Me.SelectedIndex = -1
+            ElseIf Me.SelectedIndex > index Then
+                ' The selected item moved down one place.
+                Me.SelectedIndex -= 1
             End If
         End Sub
 #End Region

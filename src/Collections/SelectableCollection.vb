@@ -63,8 +63,8 @@ Namespace Collections
 
 
         ''' <summary>
-        ''' Removing the selected position resets the field to -1 directly, so SelectedIndexChanged
-        ''' is not raised.
+        ''' Removing the selected position resets the field to -1 directly, and removing one before it
+        ''' moves the field down with its item, so SelectedIndexChanged is not raised.
         ''' </summary>
         Protected Overrides Sub RemoveItem(ByVal index As Integer)
             'Calls the base class's implementation of this method.
@@ -72,6 +72,7 @@ Namespace Collections
             'If this is the currently selected item we need to reposition
             'the selected index.
             If _selectedIndex = index Then _selectedIndex = -1
+            If _selectedIndex > index Then _selectedIndex -= 1
         End Sub
 #End Region
     End Class

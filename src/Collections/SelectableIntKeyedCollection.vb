@@ -62,8 +62,8 @@ Namespace Collections
 
 #Region "Methods"
         ''' <summary>
-        ''' Only removing the selected position clears the selection, and no event is raised when it
-        ''' does.
+        ''' Only removing the selected position clears the selection, and removing one before it moves
+        ''' the selection down with its item. No event is raised for either.
         ''' </summary>
         Protected Overrides Sub RemoveItem(ByVal index As Integer)
             'Calls the base class's implementation of this method.
@@ -71,6 +71,7 @@ Namespace Collections
             'If this is the currently selected item we need to reposition
             'the selected index.
             If _selectedIndex = index Then _selectedIndex = -1
+            If _selectedIndex > index Then _selectedIndex -= 1
         End Sub
 #End Region
 

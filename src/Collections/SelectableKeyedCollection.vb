@@ -9,6 +9,10 @@ Namespace Collections
         Inherits KeyedCollection(Of TKey, TItem)
 
         Private _selectedIndex As TKey
+        ''' <summary>
+        ''' Whether a key is selected; a value-type key is never Nothing, so it cannot tell.
+        ''' </summary>
+        Private _isSelected As Boolean
 
         Public Sub New()
 
@@ -30,6 +34,7 @@ Namespace Collections
                     Throw New KeyNotFoundException("Key value of " & value.ToString() & " was not found in the collection. If you want to set the index to null, call the ClearSelected method.")
                 Else
                     _selectedIndex = value
+                    _isSelected = True
                     RaiseEvent SelectedIndexChanged(Me, EventArgs.Empty)
                 End If
             End Set
@@ -37,7 +42,7 @@ Namespace Collections
 
         Public Property SelectedItem As TItem
             Get
-                If _selectedIndex Is Nothing Then
+                If Not _isSelected Then
                     Return Nothing
                 Else
                     Return Me(_selectedIndex)
@@ -48,6 +53,7 @@ Namespace Collections
                 ' Nothing deselects.
                 If Contains(value) Then
                     _selectedIndex = value.Key
+                    _isSelected = True
                 ElseIf value Is Nothing Then
                     'Deselect
                     ClearSelected()
@@ -62,6 +68,7 @@ Namespace Collections
         Public Sub ClearSelected()
             'Deselect; set to nothing
             _selectedIndex = Nothing
+            _isSelected = False
         End Sub
 #End Region
     End Class

@@ -50,6 +50,9 @@ Public Class CircularBufferTests
         buffer.Head = 3
         buffer.Add("f")
         Assert.Equal({"e", "b", "c", "f"}, buffer.GetBuffer())
+        buffer.Clear()
+        buffer.Add("g")
+        Assert.Equal({"g"}, buffer.GetBuffer())
     End Sub
 
     <Fact>

@@ -78,6 +78,42 @@ Public Class CollectionTests
     End Sub
 
     <Fact>
+    Public Sub RemovingAnItemBeforeTheSelectionKeepsTheSelectedItem()
+        Dim plain As New SelectableCollection(Of String)
+        plain.AddRange("a", "b", "c")
+        plain.SelectedIndex = 2
+        plain.RemoveAt(0)
+        Assert.Equal("c", plain.SelectedItem)
+
+        Dim observable As New ObservableSelectableCollection(Of String)
+        observable.AddRange("a", "b", "c")
+        observable.SelectedIndex = 2
+        observable.RemoveAt(0)
+        Assert.Equal("c", observable.SelectedItem)
+
+        Dim keyed As New SelectableIntKeyedCollection(Of NumberedItem)
+        Dim last As New NumberedItem(30)
+        keyed.Add(New NumberedItem(10))
+        keyed.Add(New NumberedItem(20))
+        keyed.Add(last)
+        keyed.SelectedIndex = 2
+        keyed.RemoveAt(0)
+        Assert.Same(last, keyed.SelectedItem)
+    End Sub
+
+    <Fact>
+    Public Sub NumberKeyedSelectionIsEmptyUntilMadeAndAfterClearing()
+        Dim keyed As New SelectableKeyedCollection(Of Integer, NumberedItem)
+        keyed.Add(New NumberedItem(0))
+        keyed.Add(New NumberedItem(5))
+        Assert.Null(keyed.SelectedItem)
+        keyed.SelectedIndex = 5
+        Assert.Equal(5, keyed.SelectedItem.Key)
+        keyed.ClearSelected()
+        Assert.Null(keyed.SelectedItem)
+    End Sub
+
+    <Fact>
     Public Sub ToArrayWorksOverAnArray()
         Assert.Equal({1, 2}, New ObservableCollection(Of Integer)(New Integer() {1, 2}).ToArray())
     End Sub

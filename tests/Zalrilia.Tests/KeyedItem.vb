@@ -65,3 +65,19 @@ Public Class KeyedItem
     End Function
 
 End Class
+
+''' <summary>
+''' An item keyed by a number, as the Integer-keyed selectable collections hold.
+''' </summary>
+Public Class NumberedItem
+    Implements IKeyable(Of Integer)
+
+    Public Event KeyChanging(sender As Object, e As KeyChangingEventArgs(Of Integer)) Implements IKeyable(Of Integer).KeyChanging
+
+    Public Sub New(key As Integer)
+        Me.Key = key
+    End Sub
+
+    Public ReadOnly Property Key As Integer Implements IKeyable(Of Integer).Key
+
+End Class
