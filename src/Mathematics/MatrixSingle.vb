@@ -214,14 +214,17 @@ Namespace Mathematics
         End Function
 
         ''' <summary>
-        ''' Each vector counts as three rows: 4 vectors need a matrix with 12 rows. The native
-        ''' routine gets the matrix's row and column counts for all three buffers, so it reads
-        ''' vectors and writes vectorsOut with that same row x column shape. The caller sizes
-        ''' vectorsOut to hold as many values as vectors.
+        ''' Each vector counts as three rows: 4 vectors need a matrix with 12 rows and one column.
+        ''' The native routine gets the matrix's row and column counts for all three buffers, so it
+        ''' reads vectors and writes vectorsOut with that same shape. The caller sizes vectorsOut
+        ''' to hold as many values as vectors.
         ''' </summary>
         Public Shared Sub Add(ByVal matrix As MatrixSingle, ByVal vectors() As Vector, ByVal vectorsOut() As Vector)
             If vectors.Length * 3 <> matrix.RowCount Then
                 Throw New InvalidOperationException("The vector column count of three doesn't match the matrix's row count (Ai != Bj). They cannot be added. (i=3, j=" & matrix.RowCount & ").")
+            End If
+            If matrix.ColumnCount <> 1 Then
+                Throw New InvalidOperationException("Vectors can only be added to a matrix with one column. (columns=" & matrix.ColumnCount & ").")
             End If
             ' Pin all three arrays so the garbage collector can't move them while the native
             ' routine holds their addresses. Pinning needs blittable element data, or Alloc throws

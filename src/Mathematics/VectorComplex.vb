@@ -432,7 +432,7 @@ Namespace Mathematics
 
                 ' Each element is two Singles, real then imaginary, 8 bytes in all, so 16 bytes
                 ' give 2 elements.
-                Dim Rows As Integer = CInt(myStream.Length / 8) 'each number is 8 bytes (4 for real, 4 for imaginary)
+                Dim Rows As Integer = CInt(myStream.Length \ 8) 'each number is 8 bytes (4 for real, 4 for imaginary)
                 Dim qCount As New VectorComplex(Rows)
                 For h As Integer = 0 To Rows - 1
                     ' Writing through Contents(h) changes the stored array element, because

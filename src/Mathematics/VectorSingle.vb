@@ -478,7 +478,7 @@ Namespace Mathematics
             Try
                 Dim count As Integer
                 ' Each Single takes four bytes, so 8 bytes give 2 values.
-                count = CInt(ms.Length / 4)
+                count = CInt(ms.Length \ 4)
 
                 'Create buffer.
                 Dim vector As New VectorSingle(count)

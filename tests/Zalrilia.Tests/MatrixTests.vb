@@ -50,6 +50,8 @@ Public Class MatrixSingleTests
 
         Assert.Equal(New Vector(11, 22, 33), vectorsOut(0))
         Assert.Equal(New Vector(44, 55, 66), vectorsOut(1))
+        Dim twoColumns As New MatrixSingle(New Single(,) {{1, 1}, {2, 2}, {3, 3}})
+        Assert.Throws(Of InvalidOperationException)(Sub() MatrixSingle.Add(twoColumns, {New Vector(10, 20, 30)}, vectorsOut))
     End Sub
 
     <Fact>
