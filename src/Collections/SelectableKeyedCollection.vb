@@ -8,7 +8,7 @@ Namespace Collections
     Public Class SelectableKeyedCollection(Of TKey, TItem As IKeyable(Of TKey))
         Inherits KeyedCollection(Of TKey, TItem)
 
-        Private _selectedIndex As TKey
+        Private _selectedKey As TKey
         ''' <summary>
         ''' Whether a key is selected; a value-type key is never Nothing, so it cannot tell.
         ''' </summary>
@@ -25,7 +25,7 @@ Namespace Collections
 #Region "Properties"
         Public Property SelectedIndex As TKey
             Get
-                Return _selectedIndex
+                Return _selectedKey
             End Get
             Set(ByVal value As TKey)
                 ' Only keys already in the collection can be selected. ClearSelected is the way to
@@ -33,7 +33,7 @@ Namespace Collections
                 If Not Contains(value) Then
                     Throw New KeyNotFoundException("Key value of " & value.ToString() & " was not found in the collection. If you want to set the index to null, call the ClearSelected method.")
                 Else
-                    _selectedIndex = value
+                    _selectedKey = value
                     _isSelected = True
                     RaiseEvent SelectedIndexChanged(Me, EventArgs.Empty)
                 End If
@@ -45,14 +45,14 @@ Namespace Collections
                 If Not _isSelected Then
                     Return Nothing
                 Else
-                    Return Me(_selectedIndex)
+                    Return Me(_selectedKey)
                 End If
             End Get
             Set(ByVal value As TItem)
                 ' Selecting by item stores its Key without raising SelectedIndexChanged. Passing
                 ' Nothing deselects.
                 If Contains(value) Then
-                    _selectedIndex = value.Key
+                    _selectedKey = value.Key
                     _isSelected = True
                 ElseIf value Is Nothing Then
                     'Deselect
@@ -67,7 +67,7 @@ Namespace Collections
 #Region "Methods"
         Public Sub ClearSelected()
             'Deselect; set to nothing
-            _selectedIndex = Nothing
+            _selectedKey = Nothing
             _isSelected = False
         End Sub
 #End Region

@@ -751,11 +751,11 @@ Namespace Mathematics
         ''' magnitude 5 and becomes (0.6, 0, 0.8).
         ''' </summary>
         Public Sub Normalize()
-            Dim num As Single = Magnitude(False)
-            If num > 0.0F Then
-                _x /= num
-                _y /= num
-                _z /= num
+            Dim length As Single = Magnitude(False)
+            If length > 0.0F Then
+                _x /= length
+                _y /= length
+                _z /= length
             End If
         End Sub
 

@@ -73,7 +73,7 @@ Namespace Mathematics
         ''' stay pinned until the call returns.
         ''' </summary>
         <DllImport("ZalriliaUnmanagedMath.dll", EntryPoint:="r4multiply_", CallingConvention:=CallingConvention.Cdecl)> _
-        Private Shared Sub _Multiply2( _
+        Private Shared Sub _Multiply( _
             <[In]()> ByVal matrixAHandle As IntPtr, _
             <[In]()> ByVal matrixBHandle As IntPtr, _
             ByRef rowCountA As Integer, ByRef crossCount As Integer, ByRef columnCountB As Integer, _

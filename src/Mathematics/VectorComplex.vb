@@ -201,24 +201,24 @@ Namespace Mathematics
         End Sub
 
         Public Sub Cross(ByVal vector As VectorComplex)
-            Dim st1 As Integer = _vector.Length
-            Dim st2 As Integer = vector.Length
-            If st1 <> st2 Then Throw New ArgumentException("Length Mismatch.")
+            Dim lengthA As Integer = _vector.Length
+            Dim lengthB As Integer = vector.Length
+            If lengthA <> lengthB Then Throw New ArgumentException("Length Mismatch.")
 
             ' The result is written back into this vector's own array, which is also the first
             ' input.
-            _ComputeXPS(_vector, vector.Contents, st1, _vector)
+            _ComputeXPS(_vector, vector.Contents, lengthA, _vector)
         End Sub
 
         Public Shared Function Cross(ByVal vectorA As VectorComplex, ByVal vectorB As VectorComplex) As VectorComplex
-            Dim st1 As Integer = vectorA.Length
-            Dim st2 As Integer = vectorB.Length
-            If st1 <> st2 Then Throw New ArgumentException("Length Mismatch.")
+            Dim lengthA As Integer = vectorA.Length
+            Dim lengthB As Integer = vectorB.Length
+            If lengthA <> lengthB Then Throw New ArgumentException("Length Mismatch.")
 
-            Dim X As New VectorComplex(st1)
-            _ComputeXPS(vectorA.Contents, vectorB.Contents, st1, X.Contents)
+            Dim ResultVector As New VectorComplex(lengthA)
+            _ComputeXPS(vectorA.Contents, vectorB.Contents, lengthA, ResultVector.Contents)
 
-            Return X
+            Return ResultVector
         End Function
 
         Public Sub Divide(ByVal vector As VectorComplex)
@@ -315,9 +315,9 @@ Namespace Mathematics
 
         Public Shared Function Offset(ByVal vector As VectorComplex, ByVal value As Complex) As VectorComplex
             ' Works on a copy made by the constructor, so the input vector is unchanged.
-            Dim XVector As New VectorComplex(vector.Contents)
-            _Offset(XVector.Contents, vector.Length, 1, value)
-            Return XVector
+            Dim ResultVector As New VectorComplex(vector.Contents)
+            _Offset(ResultVector.Contents, vector.Length, 1, value)
+            Return ResultVector
         End Function
 
         Public Sub Resize(ByVal length As Integer)
@@ -379,9 +379,9 @@ Namespace Mathematics
         ''' </summary>
         Public Function Scale(ByVal vector As VectorComplex, ByVal value As Complex) As VectorComplex
             Dim Rows As Integer = vector.Length
-            Dim XVector As New VectorComplex(vector.Contents)
-            _Scale(XVector.Contents, Rows, 1, value)
-            Return XVector
+            Dim ResultVector As New VectorComplex(vector.Contents)
+            _Scale(ResultVector.Contents, Rows, 1, value)
+            Return ResultVector
         End Function
 
         Public Sub Subtract(ByVal vector As VectorComplex)
@@ -406,9 +406,9 @@ Namespace Mathematics
 #Region "   Non-Math"
 
         Public Sub PeakHold(ByVal vector As VectorComplex)
-            Dim st1 As Integer = Me._vector.Length
-            Dim st2 As Integer = vector.Length
-            If st1 <> st2 Then Throw New ArgumentException("Length Mismatch.")
+            Dim lengthA As Integer = Me._vector.Length
+            Dim lengthB As Integer = vector.Length
+            If lengthA <> lengthB Then Throw New ArgumentException("Length Mismatch.")
 
             For r As Integer = 0 To Me._vector.Length - 1
                 ' Magnitudes are compared squared, so no square root is taken. The whole complex
@@ -433,14 +433,14 @@ Namespace Mathematics
                 ' Each element is two Singles, real then imaginary, 8 bytes in all, so 16 bytes
                 ' give 2 elements.
                 Dim Rows As Integer = CInt(myStream.Length \ 8) 'each number is 8 bytes (4 for real, 4 for imaginary)
-                Dim qCount As New VectorComplex(Rows)
+                Dim vector As New VectorComplex(Rows)
                 For h As Integer = 0 To Rows - 1
                     ' Writing through Contents(h) changes the stored array element, because
                     ' Contents returns the live array rather than a copy.
-                    qCount.Contents(h).Real = myBinaryReader.ReadSingle
-                    qCount.Contents(h).Imaginary = myBinaryReader.ReadSingle
+                    vector.Contents(h).Real = myBinaryReader.ReadSingle
+                    vector.Contents(h).Imaginary = myBinaryReader.ReadSingle
                 Next h
-                Return qCount
+                Return vector
 
             Finally
                 ' Both are closed even when a read throws.

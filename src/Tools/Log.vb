@@ -201,17 +201,17 @@ Namespace Tools
             systemText &= video.TextDump
 
             If forXMLfile Then
-                Dim xsl = ""
+                Dim items = ""
                 ' Splitting on CR and LF takes CRLF and LF line ends alike; the empty pieces
                 ' between CR and LF are skipped. For example "A\r\nB" gives two items, "A" and "B".
                 For Each line In systemText.Split(Chr(13), Chr(10))
                     If Not String.IsNullOrEmpty(line.Trim) Then
-                        xsl &= "<item><value>" & System.Security.SecurityElement.Escape(line.Trim) & "</value></item>" & Environment.NewLine
+                        items &= "<item><value>" & System.Security.SecurityElement.Escape(line.Trim) & "</value></item>" & Environment.NewLine
                     End If
                     ' The split array is evaluated once before the loop, so overwriting systemText
                     ' does not change the lines being iterated. After the last line it holds all
                     ' the items.
-                    systemText = xsl
+                    systemText = items
                 Next
             End If
 

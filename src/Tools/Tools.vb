@@ -332,27 +332,26 @@ Namespace Tools
             Dim callingMethod As MethodBase = stackTrace.GetFrame(2).GetMethod
 
             Dim output As String = String.Empty
-            Dim printToConsole As Boolean = True
+            Dim filteredOut As Boolean = True
 
-            ' The flag works inverted: False means the trace is built. With no filters set, every
-            ' call builds it.
-            If _includeMethodEndsWith Is Nothing AndAlso _includeMethodStartsWith Is Nothing Then printToConsole = False
+            ' With no filters set, every call builds the trace.
+            If _includeMethodEndsWith Is Nothing AndAlso _includeMethodStartsWith Is Nothing Then filteredOut = False
 
             If _includeMethodEndsWith IsNot Nothing Then
                 For i As Integer = 0 To _includeMethodEndsWith.Length - 1
                     ' A match on any one entry is enough, and the comparison is case-sensitive.
-                    If callingMethod.Name.EndsWith(_includeMethodEndsWith(i)) Then printToConsole = False
+                    If callingMethod.Name.EndsWith(_includeMethodEndsWith(i)) Then filteredOut = False
                 Next
             End If
 
             If _includeMethodStartsWith IsNot Nothing Then
                 For i As Integer = 0 To _includeMethodStartsWith.Length - 1
-                    If callingMethod.Name.StartsWith(_includeMethodStartsWith(i)) Then printToConsole = False
+                    If callingMethod.Name.StartsWith(_includeMethodStartsWith(i)) Then filteredOut = False
                 Next
             End If
 
             ' When a filter is set and no entry matches, the result is an empty string.
-            If Not printToConsole Then
+            If Not filteredOut Then
                 output = _PrintMethodAndArgs(callingMethod, 0, argValues) & Environment.NewLine
 
                 Dim space As String = String.Empty
