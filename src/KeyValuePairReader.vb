@@ -161,9 +161,7 @@ Public Class KeyValuePairReader
             key = key & Chr(_reader.ReadByte)
         Next
 
-        Dim result As New FieldKey(key.Trim, _reader.ReadInt32)
-
-        Return result
+        Return New FieldKey(key.Trim, _reader.ReadInt32)
 
 
     End Function
@@ -271,9 +269,7 @@ Public Class KeyValuePairReader
         Dim stringValue As String = ReadString(byteCount)
         ' The field holds the GUID's text form, and the Guid constructor throws FormatException
         ' for anything else.
-        Dim result As New System.Guid(stringValue)
-
-        Return result
+        Return New System.Guid(stringValue)
 
     End Function
 

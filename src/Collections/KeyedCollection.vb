@@ -95,7 +95,7 @@ Namespace Collections
                 Next
 
                 ' This marks the end of the items for FromBytes.
-                writer.Write("End", CInt(0))
+                writer.Write("End", 0)
             Finally
                 length = CInt(writer.PopByteCounter())
             End Try

@@ -46,7 +46,7 @@ Public Structure Complex : Implements IComparable(Of Complex)
             If currentMagnitude > 0 Then
                 ' Scaling both parts by the same factor keeps the phase. Example: (3, 4) set to
                 ' magnitude 10 becomes (6, 8).
-                Dim multiplier As Double = CDbl(Value / currentMagnitude)
+                Dim multiplier As Double = Value / currentMagnitude
 
                 Real = CSng(Real * multiplier)
                 Imaginary = CSng(Imaginary * multiplier)
@@ -246,9 +246,7 @@ Public Structure Complex : Implements IComparable(Of Complex)
 
     Public Function ToComplexDouble() As ComplexDouble
 
-        Dim Result As New ComplexDouble(Real, Imaginary)
-
-        Return Result
+        Return New ComplexDouble(Real, Imaginary)
 
     End Function
 

@@ -181,8 +181,7 @@ Public Structure ComplexDouble
     Public Function ToComplex() As Complex
 
         ' Each part is rounded to Single, and magnitudes beyond the Single range become infinity.
-        Dim Result As New Complex(CSng(Real), CSng(Imaginary))
-        Return Result
+        Return New Complex(CSng(Real), CSng(Imaginary))
 
     End Function
 

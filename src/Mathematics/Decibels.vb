@@ -22,9 +22,9 @@ Public Class Decibels
         Else
             ' A reference of 0 or less is treated as 1.
             If referenceLevel > 0.0! Then
-                value = CSng(System.Math.Log10(CDbl(value / referenceLevel)))
+                value = CSng(System.Math.Log10(value / referenceLevel))
             Else
-                value = CSng(System.Math.Log10(CDbl(value)))
+                value = CSng(System.Math.Log10(value))
             End If
         End If
 
@@ -53,9 +53,9 @@ Public Class Decibels
         If isPower = True Then
             ' The reference is used as given, without the fallback to 1, so round trips match only
             ' for a positive reference.
-            Return CSng(Pow(10.0, CDbl(value / 10.0!)) * referenceLevel)
+            Return CSng(Pow(10.0, value / 10.0!) * referenceLevel)
         Else
-            Return CSng(Pow(10.0, CDbl(value / 20.0!)) * referenceLevel)
+            Return CSng(Pow(10.0, value / 20.0!) * referenceLevel)
         End If
 
     End Function

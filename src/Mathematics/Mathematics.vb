@@ -145,9 +145,7 @@ Namespace Mathematics
         ReadOnly Property IsEmpty As Boolean
             Get
 
-                ' Converting to Single keeps NaN as NaN and turns no number into NaN, so this
-                ' gives the same result as testing the Double values.
-                If Single.IsNaN(CSng(Low)) = False OrElse Single.IsNaN(CSng(High)) = False Then
+                If Double.IsNaN(Low) = False OrElse Double.IsNaN(High) = False Then
                     Return False
                 Else
                     Return True
@@ -591,8 +589,7 @@ Namespace Mathematics
         Public Shared Shadows ReadOnly Property Empty As Vector
             Get
                 ' Builds a new (0, 0, 0) on each read.
-                Dim result As New Vector(0, 0, 0)
-                Return result
+                Return New Vector(0, 0, 0)
             End Get
         End Property
 

@@ -403,7 +403,7 @@ Namespace Mathematics
             Dim vResult As New VectorSingle(vector.Contents)
             _Offset(vResult.Contents, vector.Length, 1, value)
 
-            Return DirectCast(vResult, VectorSingle)
+            Return vResult
         End Function
 #End Region
 

@@ -211,7 +211,7 @@ Public Class CryptoTools
         Dim signedXml = New SignedXml(document)
         ' Takes the first Signature element in the XML-DSig namespace; a document without one is
         ' not verified.
-        signatureNode = document.GetElementsByTagName("Signature", "http://www.w3.org/2000/09/xmldsig#")(0)
+        signatureNode = document.GetElementsByTagName("Signature", SignedXml.XmlDsigNamespaceUrl)(0)
         If signatureNode Is Nothing Then Return False
         signedXml.LoadXml(DirectCast(signatureNode, XmlElement))
         ' Checks the reference digest and the signature value against the given public key.

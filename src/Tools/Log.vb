@@ -230,8 +230,8 @@ Namespace Tools
             Dim xslReCreate As Boolean
             Dim ns As XNamespace = "http://www.w3.org/1999/xhtml"
             Dim nsXsl As XNamespace = "http://www.w3.org/1999/XSL/Transform"
-            Dim nsXmlns As XNamespace = XNamespace.Get("http://www.w3.org/2000/xmlns/")
-            Dim nsNothing As XNamespace = XNamespace.Get("")
+            Dim nsXmlns As XNamespace = XNamespace.Xmlns
+            Dim nsNothing As XNamespace = XNamespace.None
             Dim nameHtml As XName = ns.GetName("html")
             ' The html element with xsl:version is a literal result element used as the whole
             ' stylesheet, which XSLT 1.0 allows without an xsl:stylesheet wrapper.
@@ -274,8 +274,8 @@ Namespace Tools
                     ' Define the document
                     Dim html = New XElement(nameHtml)
                     html.Add(New XAttribute(nameVersion, "1.0"))
-                    html.Add(New XAttribute(nameXsl, "http://www.w3.org/1999/XSL/Transform"))
-                    html.Add(New XAttribute(nameXmlns, "http://www.w3.org/1999/xhtml"))
+                    html.Add(New XAttribute(nameXsl, nsXsl.NamespaceName))
+                    html.Add(New XAttribute(nameXmlns, ns.NamespaceName))
 
                     With html
                         Dim body = New XElement(nameBody)
@@ -586,7 +586,6 @@ Namespace Tools
             Finally
                 th.CurrentCulture = savedCurrentCulture
             End Try
-            th = Nothing
 
         End Sub
 

@@ -228,12 +228,11 @@ Namespace Tools
                 b = (data(i) And &HF0)
                 b = b >> 4
                 b = b And &HF
-                ' b is always 0 to 15 here, so the lookup index stays in range. It goes through
-                ' text and back because Integer.Parse takes a string.
-                hexArray(i) = hexLookupArray(Integer.Parse(b))
+                ' b is always 0 to 15 here, so the lookup index stays in range.
+                hexArray(i) = hexLookupArray(b)
 
                 b = (data(i) And &HF)
-                hexArray(i) += hexLookupArray(Integer.Parse(b))
+                hexArray(i) += hexLookupArray(b)
             Next
 
             ' The brace form keeps array order, so {&H01, &HAB} gives "{01,AB}".
@@ -297,7 +296,7 @@ Namespace Tools
             Dim arguments As ParameterInfo() = method.GetParameters()
 
             ' A method without parameters gives an empty array and prints as "Name()".
-            Dim argNames As String() = New String(method.GetParameters.Length - 1) {}
+            Dim argNames As String() = New String(arguments.Length - 1) {}
             For i As Integer = 0 To arguments.Length - 1
                 argNames(i) = arguments(i).Name
             Next
@@ -353,8 +352,6 @@ Namespace Tools
             ' When a filter is set and no entry matches, the result is an empty string.
             If Not filteredOut Then
                 output = _PrintMethodAndArgs(callingMethod, 0, argValues) & Environment.NewLine
-
-                Dim space As String = String.Empty
 
                 ' Its callers start at frame 3, and each one is indented one tab deeper than the
                 ' last. With the default depth of 6 the output holds seven lines, fewer when the
